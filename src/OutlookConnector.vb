@@ -1,10 +1,10 @@
 Public Class OutlookConnector
     Implements IDisposable
 
-    Dim _Kotakti As Data.DataTable
+    Dim _Kontakti As Data.DataTable
     Dim _Planer As Data.DataTable
-    Dim Autlook As Microsoft.Office.Interop.Outlook.Application
-    Dim imaOtlook As Boolean
+    Dim OutlookApp As Microsoft.Office.Interop.Outlook.Application
+    Dim imaOutlook As Boolean
     Private Function InicijalizirajTablice() As Byte
         'kreiraj kolone planera
 
@@ -19,7 +19,7 @@ Public Class OutlookConnector
 
        
         'kontakti imaju isti id kao njihove odgovarajuæe aktivnosti u planeru
-        _Kotakti = New Data.DataTable("Kontakti")
+        _Kontakti = New Data.DataTable("Kontakti")
 
     End Function
     Sub New(Optional ByVal JePlaner As Boolean = True)
@@ -30,9 +30,9 @@ Public Class OutlookConnector
             InicijalizirajTablice()
             ' Tables are built before Outlook is started, so Planer, Kontakti and Dispose have
             ' tables even when Outlook is missing.
-            Autlook = New Microsoft.Office.Interop.Outlook.ApplicationClass
+            OutlookApp = New Microsoft.Office.Interop.Outlook.ApplicationClass
             ' Alive turns True only after Outlook starts; if it cannot start, Alive stays False.
-            imaOtlook = True
+            imaOutlook = True
             Popuni()
         Catch ex As Exception
             'nije instaliran outlook
@@ -50,7 +50,7 @@ Public Class OutlookConnector
         Dim fl As Microsoft.Office.Interop.Outlook.MAPIFolder
         Dim d As Microsoft.Office.Interop.Outlook.AppointmentItem
         Try
-            ns = Autlook.GetNamespace("MAPI")
+            ns = OutlookApp.GetNamespace("MAPI")
             fl = ns.GetDefaultFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderCalendar)
             If Not fl Is Nothing Then
                 For i As Integer = 0 To redovi.Length - 1
@@ -96,7 +96,7 @@ Public Class OutlookConnector
     Private Function Popuni() As Byte
 
         Dim ns As Microsoft.Office.Interop.Outlook.NameSpace
-        ns = Autlook.GetNamespace("MAPI")
+        ns = OutlookApp.GetNamespace("MAPI")
         Dim fl As Microsoft.Office.Interop.Outlook.MAPIFolder
         fl = ns.GetDefaultFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderCalendar)
 
@@ -140,7 +140,7 @@ Public Class OutlookConnector
     End Function
     Public Property Alive() As Boolean
         Get
-            Return imaOtlook
+            Return imaOutlook
         End Get
         Set(ByVal value As Boolean)
 
@@ -148,7 +148,7 @@ Public Class OutlookConnector
     End Property
     Public Property Kontakti() As Data.DataTable
         Get
-            Return _Kotakti
+            Return _Kontakti
         End Get
         Set(ByVal value As Data.DataTable)
 
@@ -167,10 +167,10 @@ Public Class OutlookConnector
 
     Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
-            If Not Autlook Is Nothing Then
+            If Not OutlookApp Is Nothing Then
                 Try
-                    Autlook.Quit()
-                    Autlook = Nothing
+                    OutlookApp.Quit()
+                    OutlookApp = Nothing
                 Catch ex As Exception
 
                 End Try
@@ -178,7 +178,7 @@ Public Class OutlookConnector
             End If
 
             _Planer.Dispose()
-            _Kotakti.Dispose()
+            _Kontakti.Dispose()
         End If
         Me.disposedValue = True
     End Sub
