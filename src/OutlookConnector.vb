@@ -18,7 +18,7 @@ Public Class OutlookConnector
         End With
 
        
-        'kontakti imaju isti id kao njihove odgovarajuæe aktivnosti u planeru
+        'kontakti imaju isti id kao njihove odgovarajuće aktivnosti u planeru
         _Kontakti = New Data.DataTable("Kontakti")
 
     End Function
